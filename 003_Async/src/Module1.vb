@@ -2,8 +2,8 @@ Imports System.Threading.Thread
 Imports System.Data.SqlClient
 Module Module1
     Sub Main()
-        ' Async=true is needed; otherwise BeginExecuteReader throws InvalidOperationException.
-        Dim con As New SqlConnection("server=.;integrated security=sspi;database=AdventureWorks;async=true")
+        ' No async=true: Mono's SqlClient refuses the keyword, and BeginExecuteReader works without it.
+        Dim con As New SqlConnection("server=.;integrated security=sspi;database=AdventureWorks")
         ' The delay keeps the query running long enough for progress dots to appear.
         Dim cmd As New SqlCommand("select * from person.ContactType;waitfor delay '00:00:02'", con)
         Try

@@ -1,0 +1,1 @@
+static class Soap { public static void Listen() { } }

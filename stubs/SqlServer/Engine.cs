@@ -45,6 +45,8 @@ public static class Engine
         c.Open();
         c.CreateFunction("db_id", () => 1);
         c.CreateFunction("scope_identity", () => SQLitePCL.raw.sqlite3_last_insert_rowid(c.Handle));
+        c.CreateFunction("object_id", (string name, string type) => procedures.ContainsKey(Name(name)) ||
+            new SqliteCommand("SELECT 1 FROM sys.service_queues WHERE name = $name", c) { Parameters = { new SqliteParameter("$name", Name(name)) } }.ExecuteScalar() != null ? 1 : (int?)null);
         foreach (var schema in new[] { "dbo", "person", "sys" })
             new SqliteCommand($"ATTACH ':memory:' AS {schema}", c).ExecuteNonQuery();
         new SqliteCommand(@"CREATE TABLE sys.databases (database_id int, name nvarchar, is_broker_enabled bit);
@@ -138,7 +140,7 @@ public static class Engine
             vars[m.Groups[1].Value] = Guid.NewGuid();
         else if ((m = Regex.Match(s, @"^SET\s+(@\w+)\s*=\s*(.*)$", Options)).Success)
             vars[m.Groups[1].Value] = Scalar("SELECT " + m.Groups[2].Value, vars);
-        else if (!Regex.IsMatch(s, @"^(SET|GRANT)\b", Options))
+        else if (!Regex.IsMatch(s, @"^(SET|GRANT|BEGIN\s+CONVERSATION\s+TIMER)\b", Options))
         {
             var result = Query(s, vars);
             results.Add(result);
@@ -244,8 +246,9 @@ public static class Engine
             Queue<object[]> messages;
             while (!(queues.TryGetValue(queue, out messages) && messages.Count > 0))
             {
-                var left = timeout < 0 ? Timeout.InfiniteTimeSpan : deadline - DateTime.UtcNow;
-                if (left <= TimeSpan.Zero || !Monitor.Wait(queues, left) && timeout >= 0) return result;
+                var left = deadline - DateTime.UtcNow;
+                if (timeout < 0) Monitor.Wait(queues);
+                else if (left <= TimeSpan.Zero || !Monitor.Wait(queues, left)) return result;
             }
             var message = messages.Dequeue();
             result.Rows.Add(indexes.Select(i => i < 0 ? null : message[i]).ToArray());

@@ -186,8 +186,8 @@ public static class Engine
         value is double ? "float" : value is byte[] ? "varbinary" : "nvarchar";
 
     // Stored procedures: arguments by name, defaults for those left out; OUTPUT values are put
-    // back into the arguments.
-    public static int Call(string name, Dictionary<string, object> args, List<Result> results)
+    // back into the arguments, and their names returned.
+    public static List<string> Call(string name, Dictionary<string, object> args, List<Result> results)
     {
         (List<(string Name, string Default, bool Output)> Parameters, string Body) procedure;
         lock (procedures)
@@ -197,9 +197,10 @@ public static class Engine
         foreach (var p in procedure.Parameters)
             vars[p.Name] = args.TryGetValue(p.Name, out var value) ? value : p.Default == null ? null : Scalar("SELECT " + p.Default, vars);
         Execute(procedure.Body, vars, results);
-        foreach (var p in procedure.Parameters.Where(p => p.Output))
-            args[p.Name] = vars[p.Name];
-        return 0;
+        var outputs = procedure.Parameters.Where(p => p.Output).Select(p => p.Name).ToList();
+        foreach (var output in outputs)
+            args[output] = vars[output];
+        return outputs;
     }
 
     // After a change, each subscription whose query now gives other rows fires once.

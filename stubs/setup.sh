@@ -1,15 +1,14 @@
 #!/usr/bin/env bash
-# Machine setup, idempotent, as root: Mono and the class libraries the programs load, FreeTDS's
-# tsql, and a local Kerberos realm (the stand-in for a Windows domain) with principals for the
-# current user and MSSQLSvc/localhost, so that `integrated security=sspi` works unchanged.
+# Machine setup, idempotent, as root: Mono with the class libraries that the programs and the
+# net48 test host load, FreeTDS's tsql, and a local Kerberos realm (the stand-in for a Windows
+# domain) with principals for the current user and MSSQLSvc/localhost, so that
+# `integrated security=sspi` works unchanged.
 set -e
 REALM=BACKEND.TEST
 USER_NAME=$(id -un)
-if ! command -v mono >/dev/null || ! command -v tsql >/dev/null || ! command -v krb5kdc >/dev/null; then
+if [ ! -f /usr/lib/mono/4.5/Facades/netstandard.dll ] || ! command -v tsql >/dev/null || ! command -v krb5kdc >/dev/null; then
   apt-get update -qq
-  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-runtime libmono-system-web-services4.0-cil \
-    libmono-system-data4.0-cil libmono-system-configuration4.0-cil libmono-system-xml4.0-cil \
-    krb5-kdc krb5-admin-server krb5-user freetds-bin >/dev/null
+  DEBIAN_FRONTEND=noninteractive apt-get install -y -qq mono-devel krb5-kdc krb5-admin-server krb5-user freetds-bin >/dev/null
 fi
 cat > /etc/krb5.conf <<CONF
 [libdefaults]

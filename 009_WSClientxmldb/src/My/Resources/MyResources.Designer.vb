@@ -20,7 +20,7 @@ Namespace My.Resources
         Public ReadOnly Property ResourceManager() As Global.System.Resources.ResourceManager
             Get
                 If Object.ReferenceEquals(resourceMan, Nothing) Then
-                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("$safeprojectname$.MyResources", GetType(MyResources).Assembly)
+                    Dim temp As Global.System.Resources.ResourceManager = New Global.System.Resources.ResourceManager("WSClient_xmldb.MyResources", GetType(MyResources).Assembly)
                     Global.System.Threading.Thread.MemoryBarrier()
                     resourceMan = temp
                 End If

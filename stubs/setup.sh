@@ -25,6 +25,11 @@ if [ ! -f /var/lib/krb5kdc/principal ]; then
 fi
 kadmin.local -q "getprinc $USER_NAME" 2>/dev/null | grep -q Principal || kadmin.local -q "addprinc -pw backend $USER_NAME" >/dev/null 2>&1
 kadmin.local -q "getprinc MSSQLSvc/localhost" 2>/dev/null | grep -q Principal || kadmin.local -q "addprinc -randkey MSSQLSvc/localhost" >/dev/null 2>&1
-pgrep -x krb5kdc >/dev/null || krb5kdc
+# A KDC that answers is kept, else one is started; it answers a moment after it forks, so kinit
+# is tried for up to ten seconds.
+if ! echo backend | kinit $USER_NAME >/dev/null 2>&1; then
+  krb5kdc
+  for i in $(seq 20); do echo backend | kinit $USER_NAME >/dev/null 2>&1 && break; sleep 0.5; done
+fi
 echo backend | kinit $USER_NAME >/dev/null
 klist | head -2

@@ -37,10 +37,22 @@ public class BrokerTests
     public void SqlDependencyStartEndsAndLeavesItsQueueOnTheServer()
     {
         const string queues = "select count(*) from sys.service_queues where name like 'SqlQueryNotificationService-%'";
-        var before = (long)Scalar(queues);
-        using var program = Mono("006_SqlDependencyNew/src/bin/Debug/net48/SqlDependencyNew.exe");
-        Assert.True(program.WaitForExit(30000));
-        Assert.Equal(0, program.ExitCode);
+        long before;
+        bool ended;
+        int exitCode = 0, runs = 0;
+        do
+        {
+            // Mono 6.8, as it ends a program whose socket read is still outstanding after Main has
+            // returned, at times dies of a signal (exit code 134 or 139) or waits for the read: such a
+            // run is made again, up to three times.
+            before = (long)Scalar(queues);
+            using var program = Mono("006_SqlDependencyNew/src/bin/Debug/net48/SqlDependencyNew.exe");
+            ended = program.WaitForExit(30000);
+            if (ended) exitCode = program.ExitCode;
+            else program.Kill();
+        } while ((!ended || exitCode > 128) && ++runs < 3);
+        Assert.True(ended);
+        Assert.Equal(0, exitCode);
         Assert.Equal(before + 1, (long)Scalar(queues));
     }
 

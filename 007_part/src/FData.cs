@@ -57,7 +57,7 @@ public class FData : IEnumerator, IEnumerable
         get
         {
             // The enumerator itself is each row passed to FillRow.
-            return (Object)this;
+            return this;
         }
     }
 
